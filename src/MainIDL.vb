@@ -71,10 +71,10 @@ Public Class MainIDL
                 XDOWN = it.MakeIndicatorEx(XDOWNID, ID, "xbelow", New String() {FMAID, SMAID}, New String() {""})
             End If
             If XUP.Value(0) > 0 Then
-                t.BuyAtMarketEx(i, p3.Int, "cross above long")
+                t.BuyAtMarketEx(i, 1, "cross above long")
             End If
             If XDOWN.Value(0) > 0 Then
-                t.SellAtMarketEx(i, p3.Int, "cross below sell")
+                t.SellAtMarketEx(i, 1, "cross below sell")
             End If
         Next
         ' Equity is plotted once per call, after every system has been processed.

@@ -16,12 +16,12 @@ Public Class MainIDLTests
             New Double() {10, 20}, New Double() {11, 20}, New Double() {12, 20}, New Double() {13, 20},
             New Double() {12, 22}, New Double() {11, 21}, New Double() {10, 19}})
         Assert.Equal(New String() {
-            "bar 2 #1 buy 2 @ 12 cross above long",
-            "bar 4 #2 buy 2 @ 22 cross above long",
-            "bar 5 #1 sell 2 @ 11 cross below sell",
-            "bar 6 #2 sell 2 @ 19 cross below sell"}, objects.Trade.Fills)
-        ' Series #1 lost 2 x 1, series #2 lost 2 x 3.
-        Assert.Equal(-8.0, objects.ItSelf.Plot(1))
+            "bar 2 #1 buy 1 @ 12 cross above long",
+            "bar 4 #2 buy 1 @ 22 cross above long",
+            "bar 5 #1 sell 1 @ 11 cross below sell",
+            "bar 6 #2 sell 1 @ 19 cross below sell"}, objects.Trade.Fills)
+        ' Each order is one unit, not Param3: series #1 lost 1, series #2 lost 3.
+        Assert.Equal(-4.0, objects.ItSelf.Plot(1))
     End Sub
 
     <Fact>
